@@ -1,0 +1,28 @@
+CREATE TABLE Articles (
+    ItemId INTEGER PRIMARY KEY AUTOINCREMENT,
+    PortalId INTEGER NOT NULL,
+    ModuleId INTEGER NOT NULL,
+    UserId INTEGER NOT NULL,
+    Title TEXT NOT NULL,
+    SubHead TEXT NOT NULL DEFAULT '',
+    Description TEXT NOT NULL DEFAULT '',
+    Article TEXT NOT NULL DEFAULT '',
+    Keywords TEXT NOT NULL DEFAULT '',
+    ImageFile TEXT NOT NULL DEFAULT '',
+    Categories TEXT NOT NULL DEFAULT '',
+    Featured BIT NOT NULL DEFAULT 0,
+    Authed BIT NOT NULL DEFAULT 0,
+    NumberOfViews INTEGER NOT NULL DEFAULT 0,
+    PublishDate DATETIME NOT NULL,
+    ExpireDate DATETIME,
+    CreatedDate DATETIME NOT NULL
+);
+
+CREATE TABLE ArticleComments (
+    CommentId INTEGER PRIMARY KEY AUTOINCREMENT,
+    ItemId INTEGER NOT NULL,
+    UserId INTEGER NOT NULL,
+    UserName TEXT NOT NULL,
+    Comment TEXT NOT NULL,
+    CreatedDate DATETIME NOT NULL
+);
