@@ -89,9 +89,9 @@ Public MustInherit Class ArticleDetailsTemplateBase
                 lblDescription.Text = Server.HtmlDecode(objArticle.Description)
                 If objArticle.Article.IndexOf("nolink:") <> -1 Then
                     lblArticle.Text = ""
-                ElseIf objArticle.Article.IndexOf("external:") <> -1 Then
-                    lblArticle.Text = "<a href='" & NavigateURL(objArticle.Article.Substring(9)) & "'>Read more...</a>"
                 ElseIf objArticle.Article.IndexOf("internal:") <> -1 Then
+                    lblArticle.Text = "<a href='" & NavigateURL(objArticle.Article.Substring(9)) & "'>Read more...</a>"
+                ElseIf objArticle.Article.IndexOf("external:") <> -1 Then
                     lblArticle.Text = "<a href='" & objArticle.Article.Substring(9) & "' target='new'>" & objArticle.Article.Substring(9) & "</a>"
                 Else
                     lblArticle.Text = Server.HtmlDecode(objArticle.Article)

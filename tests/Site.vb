@@ -67,6 +67,11 @@ Public Class Browser
         Return Html
     End Function
 
+    ''' <summary>The full name of the page's field or button whose id is given.</summary>
+    Public Function Name(ByVal id As String) As String
+        Return Regex.Match(Html, "[\w$]*\$" & id & "\b").Value
+    End Function
+
     ''' <summary>Posts the form with target as __EVENTTARGET and the changes (name, value, ...); a value of Nothing clears a field.</summary>
     Public Function PostBack(ByVal target As String, ByVal ParamArray changes As String()) As String
         Dim fields As New Dictionary(Of String, String)
