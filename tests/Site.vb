@@ -80,7 +80,7 @@ Public Class Browser
             For Each attribute As Match In Regex.Matches(input.Value, "(\w+)=""([^""]*)""")
                 attributes(attribute.Groups(1).Value) = WebUtility.HtmlDecode(attribute.Groups(2).Value)
             Next
-            Dim value As String = If(attributes.ContainsKey("value"), attributes("value"), "")
+            Dim value As String = If(attributes.ContainsKey("value"), attributes("value"), If(attributes("type") = "text", "", "on"))
             If attributes("type") = "text" Or attributes("type") = "hidden" Or attributes.ContainsKey("checked") Then fields(attributes("name")) = value
         Next
         For Each area As Match In Regex.Matches(Html, "<textarea [^>]*name=""([^""]+)""[^>]*>([^<]*)</textarea>")
