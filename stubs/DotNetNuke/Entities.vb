@@ -111,9 +111,9 @@ Namespace Entities.Modules
             DataProvider.ExecuteScalar("INSERT OR REPLACE INTO TabModuleSettings (TabModuleID, SettingName, SettingValue) VALUES (@p0, @p1, @p2)", tabModuleId, settingName, settingValue)
         End Sub
 
-        ''' <summary>Reads the settings of one module (table ModuleSettings) or one tab-module (TabModuleSettings) into a table.</summary>
-        Friend Function ReadSettings(ByVal table As String, ByVal id As Integer, ByVal settings As Hashtable) As Hashtable
-            Using reader As IDataReader = DataProvider.ExecuteReader("SELECT SettingName, SettingValue FROM " & table & " WHERE " & table.Replace("Settings", "ID") & " = @p0", id)
+        ''' <summary>Reads the settings of one module (ModuleSettings by ModuleID) or one tab-module (TabModuleSettings by TabModuleID) into the table.</summary>
+        Friend Function ReadSettings(ByVal table As String, ByVal idColumn As String, ByVal id As Integer, ByVal settings As Hashtable) As Hashtable
+            Using reader As IDataReader = DataProvider.ExecuteReader("SELECT SettingName, SettingValue FROM " & table & " WHERE " & idColumn & " = @p0", id)
                 While reader.Read()
                     settings(reader.GetString(0)) = reader.GetString(1)
                 End While
@@ -180,7 +180,7 @@ Namespace Entities.Modules
             Get
                 If _settings Is Nothing Then
                     Dim controller As New ModuleController
-                    _settings = controller.ReadSettings("TabModuleSettings", TabModuleId, controller.ReadSettings("ModuleSettings", ModuleId, New Hashtable))
+                    _settings = controller.ReadSettings("TabModuleSettings", "TabModuleID", TabModuleId, controller.ReadSettings("ModuleSettings", "ModuleID", ModuleId, New Hashtable))
                 End If
                 Return _settings
             End Get
@@ -197,9 +197,12 @@ Namespace Entities.Modules
     Public Class ModuleSettingsBase
         Inherits PortalModuleBase
 
+        Private _tabModuleSettings As Hashtable
+
         Public ReadOnly Property TabModuleSettings() As Hashtable
             Get
-                Return New ModuleController().ReadSettings("TabModuleSettings", TabModuleId, New Hashtable)
+                If _tabModuleSettings Is Nothing Then _tabModuleSettings = New ModuleController().ReadSettings("TabModuleSettings", "TabModuleID", TabModuleId, New Hashtable)
+                Return _tabModuleSettings
             End Get
         End Property
 

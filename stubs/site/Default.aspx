@@ -1,4 +1,5 @@
 <%@ Page Language="vb" AutoEventWireup="false" Inherits="DotNetNuke.Framework.CDefault" %>
+<%-- Stand-in for the DotNetNuke host page: the modules of the tab go into ContentPane. --%>
 <html>
 <head runat="server"><title></title></head>
 <body>
