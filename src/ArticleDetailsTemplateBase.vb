@@ -57,6 +57,7 @@ Public MustInherit Class ArticleDetailsTemplateBase
 #Region " Event Handlers "
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        Try
         'Find out what item we are going to display.
         If Not Request.Params("ItemID") Is Nothing Then
             ArticleID = Integer.Parse(Request.Params("ItemID"))
@@ -73,7 +74,6 @@ Public MustInherit Class ArticleDetailsTemplateBase
             End If
         End If
 
-        Try
             ' Load Controls only on First Page Load -- don't load again on PostBacks
             If Not Page.IsPostBack Then
 
@@ -101,8 +101,11 @@ Public MustInherit Class ArticleDetailsTemplateBase
                 Dim objUserController As New Users.UserController
                 Dim objUser As Users.UserInfo = objUserController.GetUser(PortalId, objArticle.UserId)
 
-                hypUser.Text = objUser.FullName
-                ViewState("AuthorEmail") = GetUserEmail(objArticle.UserName)
+                ' An author whose account is gone leaves the name and the comment mail empty.
+                If Not objUser Is Nothing Then
+                    hypUser.Text = objUser.FullName
+                    ViewState("AuthorEmail") = GetUserEmail(objArticle.UserName)
+                End If
                 lblViews.Text = objArticle.NumberOfViews
                 lblDatePosted.Text = DateTime.Parse(objArticle.CreatedDate.ToShortDateString)
 
@@ -122,7 +125,12 @@ Public MustInherit Class ArticleDetailsTemplateBase
                     End If
 
 
-                    imgArticleImage.ImageUrl = "~/DesktopModules/Articles/MakeThumbnail.aspx?Image=" & PortalSettings.HomeDirectory & dnnFile.Folder & dnnFile.FileName & "&w=400"
+                    ' An image whose file is no longer in the store is hidden.
+                    If dnnFile Is Nothing Then
+                        imgArticleImage.Visible = False
+                    Else
+                        imgArticleImage.ImageUrl = "~/DesktopModules/Articles/MakeThumbnail.aspx?Image=" & PortalSettings.HomeDirectory & dnnFile.Folder & dnnFile.FileName & "&w=400"
+                    End If
                 Else
                     imgArticleImage.Visible = False
                 End If

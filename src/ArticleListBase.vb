@@ -144,7 +144,7 @@ Public MustInherit Class ArticleListBase
             If SearchTerm <> "" Then
                 ' This carries the search term into the paging links, so later pages stay
                 ' within the search results.
-                ctlPagingControl.QuerystringParams = "&SearchTerm=" & SearchTerm
+                ctlPagingControl.QuerystringParams = "&SearchTerm=" & Server.UrlEncode(SearchTerm)
             End If
 
             ctlPagingControl.PageSize = ArticlesPerPage
@@ -227,9 +227,9 @@ Public MustInherit Class ArticleListBase
 
     Private Function GetData() As ArrayList
 
-        ' The result stays Nothing when the controller call throws and the exception is
-        ' handled below.
-        GetData = Nothing
+        ' The result stays an empty list when the controller call throws and the exception
+        ' is handled below.
+        GetData = New ArrayList
 
         Try  'bind Search results or All or selected Categories
 

@@ -43,7 +43,7 @@ Public Class Comments
             objComment.Comment = txtComment.Text
             Call New ArticleController().AddComment(objComment)
 
-            DotNetNuke.Services.Mail.Mail.SendMail(ArticleAuthorEmail, ArticleAuthorEmail, "New comment on your article", _
+            If ArticleAuthorEmail <> "" Then DotNetNuke.Services.Mail.Mail.SendMail(ArticleAuthorEmail, ArticleAuthorEmail, "New comment on your article", _
                 objComment.UserName & " wrote:" & vbCrLf & objComment.Comment & vbCrLf & Request.Url.ToString())
             txtComment.Text = ""
             BindComments()

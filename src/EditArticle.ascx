@@ -19,8 +19,10 @@
         <asp:DropDownList ID="cboInternal" runat="server" DataTextField="TabName" DataValueField="TabID" />
         <dnn:TextEditor ID="teDetails" runat="server" /></td></tr>
     <tr id="trApproval" runat="server"><td>Approved</td><td><asp:CheckBox ID="chkApproved" runat="server" /></td></tr>
-    <tr><td>Publish date</td><td><asp:TextBox ID="txtPublishDate" runat="server" /> <asp:HyperLink ID="cmdCalendar" runat="server" Text="Calendar" /></td></tr>
-    <tr><td>Expire date</td><td><asp:TextBox ID="txtExpireDate" runat="server" /> <asp:HyperLink ID="cmdCalendar2" runat="server" Text="Calendar" /></td></tr>
+    <tr><td>Publish date</td><td><asp:TextBox ID="txtPublishDate" runat="server" /> <asp:HyperLink ID="cmdCalendar" runat="server" Text="Calendar" />
+        <asp:CompareValidator ID="valPublishDate" runat="server" ControlToValidate="txtPublishDate" Operator="DataTypeCheck" Type="Date" EnableClientScript="False" ErrorMessage="Please enter a valid date." Display="Dynamic" /></td></tr>
+    <tr><td>Expire date</td><td><asp:TextBox ID="txtExpireDate" runat="server" /> <asp:HyperLink ID="cmdCalendar2" runat="server" Text="Calendar" />
+        <asp:CompareValidator ID="valExpireDate" runat="server" ControlToValidate="txtExpireDate" Operator="DataTypeCheck" Type="Date" EnableClientScript="False" ErrorMessage="Please enter a valid date." Display="Dynamic" /></td></tr>
     <tr><td>Featured</td><td><asp:CheckBox ID="chkFeatured" runat="server" /></td></tr>
 </table>
 <asp:LinkButton ID="cmdUpdate" runat="server" Text="Update" />

@@ -188,11 +188,12 @@ Public MustInherit Class Settings
                    For Each item As ListItem In ctlCategories.Assigned
                        categories = categories & item.Value & ","
                    Next
-                   ' With no assigned category the string stays empty, and the stored CategoryID
-                   ' is left as it was. Otherwise the trailing comma is cut, so "3,7," becomes
-                   ' "3,7".
+                   ' With no assigned category the stored CategoryID is emptied. Otherwise the
+                   ' trailing comma is cut, so "3,7," becomes "3,7".
                    If categories.Length > 1 Then
                        objModules.UpdateTabModuleSetting(TabModuleId, "CategoryID", categories.Substring(0, categories.Length - 1))
+                   Else
+                       objModules.UpdateTabModuleSetting(TabModuleId, "CategoryID", "")
                    End If
                End If
 

@@ -37,6 +37,8 @@ Public Class EditTests
         Edit("&ItemID=" & itemId)
         admin.PostBack(admin.Name("cmdUpdate"), admin.Name("txtTitle"), "")
         Assert.Equal("Regatta 2026", New ArticleController().GetArticle(itemId).Title)
+        Edit("&ItemID=" & itemId)
+        Assert.Contains("Please enter a valid date.", admin.PostBack(admin.Name("cmdUpdate"), admin.Name("txtPublishDate"), "31/31/2026"))
 
         Edit("&ItemID=" & itemId)
         Assert.DoesNotContain("Regatta", admin.PostBack(admin.Name("cmdDelete")))

@@ -25,13 +25,13 @@ Public Class ViewTests
 
     <Fact>
     Public Sub Search_ShowsTheMatches_AndItsPagesKeepTheTerm()
-        Site.Configure(11, "ArticlesPerPage", "2", "DateRange", "-1")
+        Site.Configure(11, "ArticlesPerPage", "1", "DateRange", "-1")
         reader.Open("/Default.aspx?tabid=1")
         Dim html As String = reader.PostBack("", reader.Name("txtSearch"), "meadow", reader.Name("cmdSearch"), "Search")
         Assert.Contains("Spring in the meadow", html)
         Assert.DoesNotContain("Boats in the harbour", html)
-        html = reader.PostBack("", reader.Name("txtSearch"), "the", reader.Name("cmdSearch"), "Search")
-        Assert.Contains("CurrentPage=2&amp;SearchTerm=the", html)
+        html = reader.PostBack("", reader.Name("txtSearch"), "in the", reader.Name("cmdSearch"), "Search")
+        Assert.Contains("CurrentPage=2&amp;SearchTerm=in+the", html)
     End Sub
 
     <Fact>
@@ -66,6 +66,19 @@ Public Class ViewTests
         Assert.Equal(views + 1, New ArticleController().GetArticle(1).NumberOfViews)
         Assert.Contains("<a href='http://example.com/cup-final' target='new'>", reader.Open("/Default.aspx?tabid=1&mid=1&ctl=Details&ItemID=2"))
         Assert.Contains("<a href='/Default.aspx?tabid=2'>Read more...</a>", reader.Open("/Default.aspx?tabid=1&mid=1&ctl=Details&ItemID=3"))
+
+        ' An article whose author and image file are gone still shows, and takes comments.
+        Dim orphan As ArticleInfo = New ArticleController().GetArticle(1)
+        orphan.ModuleId = 99
+        orphan.UserId = 99
+        orphan.ImageFile = "FileID=99"
+        orphan.ItemId = New ArticleController().AddArticle(orphan)
+        Site.Configure(11, "AllowComments", "True")
+        Dim admin As New Browser
+        admin.Open("/Default.aspx?tabid=1&signin=admin")
+        Assert.DoesNotContain("MakeThumbnail", admin.Open("/Default.aspx?tabid=1&mid=1&ctl=Details&ItemID=" & orphan.ItemId))
+        Assert.Contains("Who wrote this?", admin.PostBack(admin.Name("cmdAddComment"), admin.Name("txtComment"), "Who wrote this?"))
+        Call New ArticleController().DeleteArticle(orphan.ItemId)
     End Sub
 
     <Fact>
