@@ -120,9 +120,9 @@ Public MustInherit Class ArticleListBase
             'this allows for the display of all articles in the list. not category specific, or site wide.
             If Request("ShowAll") = "True" Then
                 CategoryList = ""
-                SiteWide = CType("True", Boolean)
-                Featured = CType("False", Boolean)
-                DateRange = CType("-1", Integer)
+                SiteWide = True
+                Featured = False
+                DateRange = -1
                 IgnoreExpired = True
             End If
 
@@ -138,7 +138,7 @@ Public MustInherit Class ArticleListBase
             ' Only the query string is checked for the page number. Without one, the list
             ' starts at page 1.
             If Request.QueryString("CurrentPage") <> "" Then
-                CurrentPage = CType(Request.QueryString("CurrentPage"), String)
+                CurrentPage = Request.QueryString("CurrentPage")
             End If
 
             If SearchTerm <> "" Then
@@ -371,8 +371,7 @@ Public MustInherit Class ArticleListBase
     End Sub
 
     Private Sub ShowComments(ByVal e As DataListItemEventArgs)
-        ' CType("True", Boolean) is True, so this is just a test of the AllowComments setting.
-        If bAllowComments = CType("True", Boolean) Then
+        If bAllowComments Then
             Try
                 Dim obj As New ArticleController
                 Dim colComments As ArrayList = obj.GetComments(Convert.ToInt32(DataBinder.Eval(e.Item.DataItem, "ItemId")))
@@ -391,7 +390,7 @@ Public MustInherit Class ArticleListBase
     Private Sub ShowMoreArticles(ByVal e As DataListItemEventArgs)
         Dim MoreArticles As HyperLink = e.Item.FindControl("lnkMoreArticles")
         ' MoreArticlesPage must hold a numeric tab id when this link is enabled.
-        If bMoreArticles = CType("True", Boolean) Then 'More Articles Link
+        If bMoreArticles Then 'More Articles Link
             MoreArticles.Visible = True
             MoreArticles.NavigateUrl = Common.Globals.NavigateURL(CType(Settings("MoreArticlesPage"), Integer))
         Else
