@@ -107,7 +107,7 @@ Public MustInherit Class ArticleDetailsTemplateBase
                     ViewState("AuthorEmail") = GetUserEmail(objArticle.UserName)
                 End If
                 lblViews.Text = objArticle.NumberOfViews
-                lblDatePosted.Text = DateTime.Parse(objArticle.CreatedDate.ToShortDateString)
+                lblDatePosted.Text = objArticle.CreatedDate.ToShortDateString
 
                 'add page keywords to header
                 If objArticle.Keywords <> "" Then

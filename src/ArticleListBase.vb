@@ -155,10 +155,8 @@ Public MustInherit Class ArticleListBase
 
             ' Paging runs before the bind because GetDataPage sets the record total and may
             ' hide the paging control.
-            Dim AllArticles As ArrayList = GetDataPage()
-
             'BindDataset
-            lstArticles.DataSource = AllArticles
+            lstArticles.DataSource = GetDataPage()
             lstArticles.DataBind()
 
         Catch exc As Exception  'Module failed to load
@@ -425,11 +423,9 @@ Public MustInherit Class ArticleListBase
                 End If
 
                 If Not objFileInfo Is Nothing Then
-                    Dim strCurrentImage As String
                     ' The full path is URL-encoded because it is passed inside the query
                     ' string. The width comes from the ImageWidth setting or defaults to 200.
-                    strCurrentImage = "~/DesktopModules/Articles/MakeThumbnail.aspx?Image=" & Server.UrlEncode(PortalSettings.HomeDirectory & objFileInfo.Folder & objFileInfo.FileName) & "&w=" & Me.MaxImageWidth
-                    Return strCurrentImage
+                    Return "~/DesktopModules/Articles/MakeThumbnail.aspx?Image=" & Server.UrlEncode(PortalSettings.HomeDirectory & objFileInfo.Folder & objFileInfo.FileName) & "&w=" & Me.MaxImageWidth
                 Else
                     Return ""
                 End If
